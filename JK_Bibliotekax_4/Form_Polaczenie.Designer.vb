@@ -32,16 +32,16 @@
         ' Label1 .. Label4
         ' 
         Label1.Location = New System.Drawing.Point(12, 15)
-        Label1.Size = New System.Drawing.Size(110, 13)
+        Label1.AutoSize = True
         Label1.Text = "Serwer SQL"
         Label2.Location = New System.Drawing.Point(12, 41)
-        Label2.Size = New System.Drawing.Size(110, 13)
+        Label2.AutoSize = True
         Label2.Text = "Baza danych"
         Label3.Location = New System.Drawing.Point(12, 67)
-        Label3.Size = New System.Drawing.Size(110, 13)
+        Label3.AutoSize = True
         Label3.Text = "Użytkownik"
         Label4.Location = New System.Drawing.Point(12, 93)
-        Label4.Size = New System.Drawing.Size(110, 13)
+        Label4.AutoSize = True
         Label4.Text = "Hasło"
         ' 
         ' TB_Serwer, TB_Baza, TB_Uzytkownik, TB_Haslo
