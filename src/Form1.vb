@@ -489,7 +489,7 @@ Public Class Form1
 
         pStr = pStr & " and  rtrim(ltrim(Twr_Nazwa)) <> ''  " & vbNewLine
 
-        If Czy_Pomijac_Waga_0 = False Then
+        If Czy_Pomijac_Waga_0 = True Then
             pStr = pStr & " and  Twr_WagaKG <> 0  " & vbNewLine
         End If
 
