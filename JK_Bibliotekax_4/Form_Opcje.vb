@@ -5,7 +5,7 @@
 Public Class Form_Opcje
     Inherits Form
 
-    Private WithEvents Panel_Parametry As New Panel With {.Dock = DockStyle.Fill, .AutoScroll = True}
+    Private WithEvents Panel_Parametry As New Panel With {.Name = "Panel_Parametry", .Dock = DockStyle.Fill, .AutoScroll = True}
     Private WithEvents Button_OK As New Button With {.Name = "Button_OK", .Text = "OK", .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
     Private WithEvents Button_Anuluj As New Button With {.Name = "Button_Anuluj", .Text = "Anuluj", .DialogResult = DialogResult.Cancel,
                                                         .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
