@@ -10,6 +10,7 @@ Public Module Srodowisko
     Public Katalog_FTP As String
     Public Port_FTP As Integer
     Private pFTP As Process
+    Private pWM As Process
     Public Katalog As String
 
     Public Function Wolny_Port() As Integer
@@ -30,6 +31,16 @@ Public Module Srodowisko
         For i As Integer = 0 To 3
             JK_Rejestry.Rejestr_Zapisz(Module_JK_Tabele.Nazwy_Polaczenia(i), pDane(i), False)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' A window manager (openbox) on the tests' display, for minimizing and restoring windows.
+    ''' </summary>
+    Public Sub Uruchom_Menedzer_Okien()
+        If pWM IsNot Nothing Then Exit Sub
+        pWM = Process.Start(New ProcessStartInfo("openbox") With {.UseShellExecute = False})
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not pWM.HasExited Then pWM.Kill()
+        Threading.Thread.Sleep(1500)
     End Sub
 
     Public Sub Uruchom_FTP()

@@ -28,6 +28,7 @@ Public Class Test_Ustawienia
             Ustawienia(pForm, "Button_OK")
             Assert.Equal("ftp://127.0.0.1:2999", JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False))
             Assert.Equal("Tak", JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False))
+            Assert.Equal("Tak", JK_Rejestry.Rejestr_Odczytaj("Pomijaj towary z wagą = 0 <Tak/Nie>", False))
             Assert.Equal(17, pForm._Form_Opcje.Controls.Find("Panel_Parametry", True).Single.Controls.OfType(Of TextBoxBase).Count +
                              pForm._Form_Opcje.Controls.Find("Panel_Parametry", True).Single.Controls.OfType(Of ComboBox).Count)
         End Using
