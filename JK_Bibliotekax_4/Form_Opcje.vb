@@ -13,10 +13,10 @@ Public Class Form_Opcje
     Public Sub New()
         Text = "Ustawienia"
         StartPosition = FormStartPosition.Manual
-        ClientSize = New Size(600, 420)
-        Dim pDol As New Panel With {.Dock = DockStyle.Bottom, .Height = 36}
-        Button_OK.Location = New Point(432, 7)
-        Button_Anuluj.Location = New Point(513, 7)
+        ClientSize = New Size(640, 420)
+        Dim pDol As New Panel With {.Dock = DockStyle.Bottom, .Size = New Size(640, 36)}
+        Button_OK.Location = New Point(472, 7)
+        Button_Anuluj.Location = New Point(553, 7)
         pDol.Controls.AddRange(New Control() {Button_OK, Button_Anuluj})
         Controls.Add(Panel_Parametry)
         Controls.Add(pDol)
@@ -44,7 +44,7 @@ Public Class Form_Opcje
             End If
             pGrupa = pPar.Grupa
 
-            Panel_Parametry.Controls.Add(New Label With {.Text = pPar.Nazwa, .Location = New Point(8, pY + 3), .Size = New Size(300, 16)})
+            Panel_Parametry.Controls.Add(New Label With {.Text = pPar.Nazwa, .Location = New Point(8, pY + 3), .Size = New Size(340, 16)})
             Dim pPole As Control
             If pPar.Typ = JK_Struktury.MyApp_Par_Dodatkowe_Class.Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Lista_Rozwijana Then
                 Dim pLista As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
@@ -55,7 +55,7 @@ Public Class Form_Opcje
             End If
             pPole.Name = pPar.Nazwa
             pPole.Tag = pPar
-            pPole.Location = New Point(316, pY)
+            pPole.Location = New Point(352, pY)
             pPole.Size = New Size(250, 20)
             Panel_Parametry.Controls.Add(pPole)
             pPole.Text = "" & JK_Rejestry.Rejestr_Odczytaj(pPar.Nazwa, pPar.Rejestr_HKLM)
