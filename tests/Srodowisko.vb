@@ -40,7 +40,7 @@ Public Module Srodowisko
         If pWM IsNot Nothing Then Exit Sub
         pWM = Process.Start(New ProcessStartInfo("openbox") With {.UseShellExecute = False})
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not pWM.HasExited Then pWM.Kill()
-        Threading.Thread.Sleep(1500)
+        Threading.Thread.Sleep(2000)
     End Sub
 
     Public Sub Uruchom_FTP()
