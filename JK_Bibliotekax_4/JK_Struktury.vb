@@ -13,7 +13,6 @@ Public Class JK_Struktury
 
             Public Rejestr_HKLM As Boolean
             Public Nazwa As String
-            Public Wartosc_Domyslna As String
             Public Grupa As String
             Public Typ As MyApp_Par_Dodatkowe_Enum_Typ_Elementow
             Public Wartosci() As String
@@ -28,7 +27,7 @@ Public Class JK_Struktury
         Public Sub AddNew(ByVal _HKLM As Boolean, ByVal _Nazwa As String, ByVal _Wartosc_Domyslna As String, Optional ByVal _Grupa As String = "",
                           Optional ByVal _Typ As Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Pole_Tekstowe,
                           Optional ByVal _Wartosci() As String = Nothing)
-            Dim pPar As New Par_Dodatkowy With {.Rejestr_HKLM = _HKLM, .Nazwa = _Nazwa, .Wartosc_Domyslna = _Wartosc_Domyslna, .Grupa = _Grupa,
+            Dim pPar As New Par_Dodatkowy With {.Rejestr_HKLM = _HKLM, .Nazwa = _Nazwa, .Grupa = _Grupa,
                                                 .Typ = _Typ, .Wartosci = IIf(_Wartosci Is Nothing, New String() {}, _Wartosci)}
             Dim pIndeks As Integer = Lista.FindIndex(Function(p) p.Nazwa = _Nazwa)
             If pIndeks >= 0 Then Lista(pIndeks) = pPar Else Lista.Add(pPar)
@@ -50,8 +49,7 @@ Public Class JK_Struktury
         End Enum
 
         ''' <summary>
-        ''' Kolumny wartości w Oddaj_Liste_ID_Towarow_W_Grupach_OPT: Brak - samo ID towaru,
-        ''' Tabulator - ID i ścieżka grupy rozdzielone tabulatorem.
+        ''' Separator kolumn listy z Oddaj_Liste_ID_Towarow_W_Grupach_OPT; lista ma jedną kolumnę (ID).
         ''' </summary>
         Public Enum _Separator_Kolumn_Enum
             Brak
@@ -121,7 +119,7 @@ Public Class JK_Struktury
 
         ''' <summary>
         ''' ID towarów z grup pod ścieżką (z drzewa grup Optimy, CDN.TwrGrupy). Klucz: ID towaru;
-        ''' wartość: ID jako tekst (z tabulatorem i ścieżką grupy dla _Separator = Tabulator).
+        ''' wartość: ID jako tekst.
         ''' </summary>
         Public Function Oddaj_Liste_ID_Towarow_W_Grupach_OPT(ByVal _Sciezka As String, ByVal _Co_Zawiera As Co_Zawiera_Sciezka_Grup_Enum,
                                                              ByVal _Czy_Z_Grupy_Top As Boolean, ByVal _Wszystkie_Poziomy As Boolean,
@@ -129,14 +127,14 @@ Public Class JK_Struktury
             Co_Zawiera_Sciezka_Grup = _Co_Zawiera
             Czy_Wysylac_Z_Grupy_Top = _Czy_Z_Grupy_Top
             Wczytaj_Grupy_Z_Tabeli("CDN.TwrGrupy", "TwG_GIDTyp = -16 and TwG_GrOTyp = -16", "TwG_TwGID", "TwG_GIDNumer", "TwG_GrONumer", "TwG_Kod", "TwG_Nazwa")
-            Dim pGrupy As Dictionary(Of Integer, Grupa) = Oddaj_Grupy_By_Sciezka(_Sciezka, _Wszystkie_Poziomy).ToDictionary(Function(g) g.ID)
+            Dim pGrupy As New HashSet(Of Integer)(Oddaj_Grupy_By_Sciezka(_Sciezka, _Wszystkie_Poziomy).Select(Function(g) g.ID))
 
             Dim pWynik As New Dictionary(Of Integer, String)
             Dim pDT As DataTable = Module_JK_Tabele.Tabela_Select("TwG_GIDNumer, TwG_GrONumer", "CDN.TwrGrupy", "TwG_GIDTyp = 16", "TwG_GIDNumer", False, 0)
             For Each pRow As DataRow In pDT.Rows
                 Dim pID As Integer = pRow(0)
-                If pGrupy.ContainsKey(pRow(1)) AndAlso Not pWynik.ContainsKey(pID) Then
-                    pWynik.Add(pID, pID.ToString & IIf(_Separator = _Separator_Kolumn_Enum.Tabulator, vbTab & pGrupy(pRow(1)).Sciezka, ""))
+                If pGrupy.Contains(pRow(1)) AndAlso Not pWynik.ContainsKey(pID) Then
+                    pWynik.Add(pID, pID.ToString)
                 End If
             Next
             Return pWynik

@@ -93,8 +93,8 @@ Public Module Srodowisko
         Return pForm
     End Function
 
-    Public Function Tekst_Plikow(ByVal _Katalog As String, Optional ByVal _Wzorzec As String = "*") As String
-        Return String.Join(vbLf, Directory.GetFiles(_Katalog, _Wzorzec).OrderBy(Function(p) p).Select(Function(p) File.ReadAllText(p)))
+    Public Function Tekst_Plikow(ByVal _Katalog As String) As String
+        Return String.Join(vbLf, Directory.GetFiles(_Katalog).OrderBy(Function(p) p).Select(Function(p) File.ReadAllText(p)))
     End Function
 
 End Module

@@ -74,7 +74,6 @@ Public Class Serwer_TDS
                             ' ALL_HEADERS (its total length first) precede the UCS-2 text.
                             Dim pNaglowki As Integer = BitConverter.ToInt32(pDane, 0)
                             Wyslij(pStrumien, Zapytanie(Encoding.Unicode.GetString(pDane, pNaglowki, pDane.Length - pNaglowki)))
-                        Case &H6 : Wyslij(pStrumien, Done(&H20, 0, 0))
                         Case Else : Exit Do
                     End Select
                 Loop
