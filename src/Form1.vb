@@ -228,138 +228,141 @@ Public Class Form1
     Sub Eksport()
         ' PLIK LOG
         Dim wfile_Log As System.IO.TextWriter = New System.IO.StreamWriter(JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog LOG na dysku", False).ToString.Trim, "\") & "LOG_" & Format(Now, "yyyyMMdd_HHmmss") & ".txt", True)
+        Try
 
-        Me.Refresh()
-        TS_ProgressBar.Visible = True
-        TSL_Status.Text = "Eksportuję ..."
-        TSL_Status.Visible = True
-        ' The timer is stopped for the run because DoEvents pumps messages, and a tick could
-        ' otherwise start a second export inside this one.
-        Timer1.Enabled = False
-        Label_kolejne.Visible = False
+            Me.Refresh()
+            TS_ProgressBar.Visible = True
+            TSL_Status.Text = "Eksportuję ..."
+            TSL_Status.Visible = True
+            ' The timer is stopped for the run because DoEvents pumps messages, and a tick could
+            ' otherwise start a second export inside this one.
+            Timer1.Enabled = False
+            Label_kolejne.Visible = False
 
-        If JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo Then
-            JK_Bibliotekax_4.Module_JK_Licencja.JK_Czy_Demo()
+            If JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo Then
+                JK_Bibliotekax_4.Module_JK_Licencja.JK_Czy_Demo()
 
+                TS_ProgressBar.Visible = False
+                TSL_Status.Visible = False
+
+                wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wersja DEMO eksportuje 10 towarów!")
+                wfile_Log.Flush()
+            End If
+
+            ' This lets the status bar repaint before the long query blocks the UI thread.
+            Application.DoEvents()
+
+            Dim KatalogDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
+            Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
+            Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
+            Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
+            ' pFTPActive holds the value for UsePassive: "Tak" gives False (active mode), and anything
+            ' else gives True (passive).
+            Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
+            Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
+
+            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
+            wfile_Log.Flush()
+            ' The price numbers are read as text and converted to the Integer parameters. A value that
+            ' is not numeric throws before any query runs.
+            Dim Str1 As String = Przygotuj_Plik(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod rrupy do wysyłki", False).ToString.Trim,
+                                                JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod magazynu do wysyłki", False).ToString.Trim,
+                                                JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny brutto", False).ToString.Trim,
+                                                JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny netto", False).ToString.Trim)
+
+            ' An empty result writes no file, but the upload below still sends any XML already in the
+            ' folder.
+            If Str1.Trim <> "" Then
+                Dim Enc As New System.Text.UTF8Encoding(False)
+                ' UTF8Encoding(False) writes no byte order mark. The header inside the text already
+                ' declares utf-8.
+                Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
+                Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
+                fileTO1.Write(Str1)
+                fileTO1.Flush()
+                fileTO1.Close()
+            End If
+
+            ' Wysyłka na FTP
+            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wysyłka na FTP...")
+            wfile_Log.Flush()
+
+            ' Every *.xml in the folder is uploaded, including Eksport_Grupy_* files and files left
+            ' from earlier failed uploads. Only uploaded files are moved, so a failed file is sent
+            ' again on the next run.
+            Dim FileNames() As String = System.IO.Directory.GetFiles(KatalogDysk, "*.xml")
+            If FileNames.Length > 0 Then
+                For Each fname In FileNames
+                    fname = Mid(fname, InStrRev(fname, "\") + 1)
+
+                    Dim pLogStr As String = "Eksport przebiegł pomyślnie."
+
+                    Try
+                        ' The FTP URL is the configured address followed directly by the file name.
+                        Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
+                        request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
+                        request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
+                        ' The timeout is given in milliseconds and converted from the stored text. A
+                        ' value that is not numeric goes to the Catch.
+                        request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
+                        ' Nothing turns off any default proxy, so the request connects to the server
+                        ' directly.
+                        request.Proxy = Nothing
+                        request.UsePassive = pFTPActive
+
+                        Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
+                        Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
+                        PDrequestStream.Write(pFile, 0, pFile.Length)
+                        PDrequestStream.Flush()
+                        PDrequestStream.Close()
+                        PDrequestStream.Dispose()
+
+                        ' przeniesienie plików do katalogu wyslane
+                        Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
+
+                        pLogStr = pLogStr & " [" & fname & "]"
+
+                        ' 1500 is the balloon timeout in milliseconds.
+                        NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
+
+                        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
+                        wfile_Log.Flush()
+
+                    Catch Ex As Exception
+                        pLogStr = "Eksport z błędami! [" & fname & "] " & vbNewLine & Ex.Message
+
+                        NotifyIcon1.ShowBalloonTip(150000, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
+
+                        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
+                        wfile_Log.Flush()
+                    End Try
+
+                    ' This keeps the window responsive between uploads.
+                    Application.DoEvents()
+                Next
+            Else
+                NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & "Brak danych do eksportu.", ToolTipIcon.Info)
+
+                wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & "Brak danych do eksportu.")
+                wfile_Log.Flush()
+            End If
+
+        Finally
+            wfile_Log.Flush()
+            wfile_Log.Close()
+
+            ' Automatic runs resume only if the box is still checked, with the countdown reset to the
+            ' full interval.
+            Timer1.Enabled = CheckBox_Automat.Checked
+            If CheckBox_Automat.Checked Then
+                Me.__czas = NumericUpDown1.Value
+                Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
+                Label_kolejne.Visible = True
+            End If
             TS_ProgressBar.Visible = False
-            TSL_Status.Visible = False
-
-            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wersja DEMO eksportuje 10 towarów!")
-            wfile_Log.Flush()
-        End If
-
-        ' This lets the status bar repaint before the long query blocks the UI thread.
-        Application.DoEvents()
-
-        Dim KatalogDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
-        Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
-        Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
-        Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
-        ' pFTPActive holds the value for UsePassive: "Tak" gives False (active mode), and anything
-        ' else gives True (passive).
-        Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
-        Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
-
-        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
-        wfile_Log.Flush()
-        ' The price numbers are read as text and converted to the Integer parameters. A value that
-        ' is not numeric throws before any query runs.
-        Dim Str1 As String = Przygotuj_Plik(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod rrupy do wysyłki", False).ToString.Trim,
-                                            JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod magazynu do wysyłki", False).ToString.Trim,
-                                            JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny brutto", False).ToString.Trim,
-                                            JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny netto", False).ToString.Trim)
-
-        ' An empty result writes no file, but the upload below still sends any XML already in the
-        ' folder.
-        If Str1.Trim <> "" Then
-            Dim Enc As New System.Text.UTF8Encoding(False)
-            ' UTF8Encoding(False) writes no byte order mark. The header inside the text already
-            ' declares utf-8.
-            Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
-            Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
-            fileTO1.Write(Str1)
-            fileTO1.Flush()
-            fileTO1.Close()
-        End If
-
-        ' Wysyłka na FTP
-        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wysyłka na FTP...")
-        wfile_Log.Flush()
-
-        ' Every *.xml in the folder is uploaded, including Eksport_Grupy_* files and files left
-        ' from earlier failed uploads. Only uploaded files are moved, so a failed file is sent
-        ' again on the next run.
-        Dim FileNames() As String = System.IO.Directory.GetFiles(KatalogDysk, "*.xml")
-        If FileNames.Length > 0 Then
-            For Each fname In FileNames
-                fname = Mid(fname, InStrRev(fname, "\") + 1)
-
-                Dim pLogStr As String = "Eksport przebiegł pomyślnie."
-
-                Try
-                    ' The FTP URL is the configured address followed directly by the file name.
-                    Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
-                    request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
-                    request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
-                    ' The timeout is given in milliseconds and converted from the stored text. A
-                    ' value that is not numeric goes to the Catch.
-                    request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
-                    ' Nothing turns off any default proxy, so the request connects to the server
-                    ' directly.
-                    request.Proxy = Nothing
-                    request.UsePassive = pFTPActive
-
-                    Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
-                    Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
-                    PDrequestStream.Write(pFile, 0, pFile.Length)
-                    PDrequestStream.Flush()
-                    PDrequestStream.Close()
-                    PDrequestStream.Dispose()
-
-                    ' przeniesienie plików do katalogu wyslane
-                    Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
-
-                    pLogStr = pLogStr & " [" & fname & "]"
-
-                    ' 1500 is the balloon timeout in milliseconds.
-                    NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
-
-                    wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
-                    wfile_Log.Flush()
-
-                Catch Ex As Exception
-                    pLogStr = "Eksport z błędami! [" & fname & "] " & vbNewLine & Ex.Message
-
-                    NotifyIcon1.ShowBalloonTip(150000, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
-
-                    wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
-                    wfile_Log.Flush()
-                End Try
-
-                ' This keeps the window responsive between uploads.
-                Application.DoEvents()
-            Next
-        Else
-            NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & "Brak danych do eksportu.", ToolTipIcon.Info)
-
-            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & "Brak danych do eksportu.")
-            wfile_Log.Flush()
-        End If
-
-        wfile_Log.Flush()
-        wfile_Log.Close()
-
-        ' Automatic runs resume only if the box is still checked, with the countdown reset to the
-        ' full interval.
-        Timer1.Enabled = CheckBox_Automat.Checked
-        If CheckBox_Automat.Checked Then
-            Me.__czas = NumericUpDown1.Value
-            Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
-            Label_kolejne.Visible = True
-        End If
-        TS_ProgressBar.Visible = False
-        TSL_Status.Visible = True
-        TSL_Status.Text = "Oczekiwanie na eksport..."
+            TSL_Status.Visible = True
+            TSL_Status.Text = "Oczekiwanie na eksport..."
+        End Try
     End Sub
 
     ''' <summary>
@@ -465,7 +468,7 @@ Public Class Form1
         pStr = pStr & " SELECT  " & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " top(10) ", "") & " Twr_NumerKat, ((select sum(Twes_ESklepStatus *10 + Twes_ESklepDostepnosc) from cdn.TwrESklep where Twes_TwrId = Twr_TwrId)) as DstStatus, Twr_Nazwa, Twr_EAN, Twr_Stawka, Twr_TwrId, Twr_Kod, ISNULL " & vbNewLine
 
         ' - nowe liczenie ilosci
-        pStr = pStr & " ((SELECT     Ilosc FROM         dbo.JK_Dostepne_MagTwr(GETDATE(), CDN.Magazyny.Mag_MagId, CDN.Towary.Twr_TwrId) AS JK_Dostepne_MagTwr_1), 0) AS Ilosc,  " & vbNewLine
+        pStr = pStr & " ((SELECT     Dostepne FROM         dbo.JK_Dostepne_MagTwr(GETDATE(), CDN.Magazyny.Mag_MagId, CDN.Towary.Twr_TwrId) AS JK_Dostepne_MagTwr_1), 0) AS Ilosc,  " & vbNewLine
 
         pStr = pStr & " case when isnull( SUM(CDN.TraSElem.TrS_Ilosc),1) = 0 then SUM(CDN.TraSElem.TrS_Wartosc) else"
         pStr = pStr & " SUM(CDN.TraSElem.TrS_Wartosc) / isnull( SUM(CDN.TraSElem.TrS_Ilosc),1) end "
@@ -679,144 +682,147 @@ Public Class Form1
     Private Sub Eksportuj_Grupy()
         ' PLIK LOG
         Dim wfile_Log As System.IO.TextWriter = New System.IO.StreamWriter(JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog LOG na dysku", False).ToString.Trim, "\") & "LOG_" & Format(Now, "yyyyMMdd_HHmmss") & ".txt", True)
+        Try
 
-        Me.Refresh()
-        TS_ProgressBar.Visible = True
-        TSL_Status.Text = "Eksportuję ..."
-        TSL_Status.Visible = True
-        Timer1.Enabled = False
-        Label_kolejne.Visible = False
+            Me.Refresh()
+            TS_ProgressBar.Visible = True
+            TSL_Status.Text = "Eksportuję ..."
+            TSL_Status.Visible = True
+            Timer1.Enabled = False
+            Label_kolejne.Visible = False
 
-        If JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo Then
-            JK_Bibliotekax_4.Module_JK_Licencja.JK_Czy_Demo()
+            If JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo Then
+                JK_Bibliotekax_4.Module_JK_Licencja.JK_Czy_Demo()
+
+                TS_ProgressBar.Visible = False
+                TSL_Status.Visible = False
+
+                wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wersja DEMO eksportuje 10 towarów!")
+                wfile_Log.Flush()
+            End If
+
+            Application.DoEvents()
+
+            Dim KatalogDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
+            Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
+            Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
+            Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
+            Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
+            Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
+
+            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
+            wfile_Log.Flush()
+            Dim Str1 As String = ""
+
+            ' ---------------------------------------
+            ' GRUPY
+            pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
+
+            Dim pListaGrup As Dictionary(Of Integer, String) = pGrupy.Oddaj_Liste_ID_Towarow_W_Grupach_OPT(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw, True, True, JK_Bibliotekax_4.JK_Struktury.Grupy_Class._Separator_Kolumn_Enum.Tabulator)
+
+            ' A new instance is created so that only the settings below apply to the loaded tree.
+            pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
+            pGrupy.Separator_Grup = "\"
+            pGrupy.Co_Zawiera_Sciezka_Grup = JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw
+            pGrupy.Czy_Wysylac_Z_Grupy_Top = Czy_Wysylac_Z_Grupy_Top
+            pGrupy.Wczytaj_Grupy_Z_Tabeli("CDN.TwrGrupy", "TwG_GIDTyp = -16 and TwG_GrOTyp = -16", "TwG_TwGID", "TwG_GIDNumer", "TwG_GrONumer", "TwG_Kod", "TwG_Nazwa")
+
+            Dim pGrupy_Table() As JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Grupa = pGrupy.Oddaj_Grupy_By_Sciezka(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, True)
+
+            Str1 = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>" & vbNewLine & "<data>" & vbNewLine
+            For Each Grupa In pGrupy_Table
+                Str1 = Str1 & "  <Grupa>" & vbNewLine
+                Str1 = Str1 & "    <ID>" & Grupa.ID & "</ID>" & vbNewLine
+                Str1 = Str1 & "    <ParentID>" & Grupa.ParentID & "</ParentID>" & vbNewLine
+                Str1 = Str1 & "    <Sciezka><![CDATA[" & Grupa.Sciezka & "]]></Sciezka>" & vbNewLine
+                Str1 = Str1 & "    <Kod><![CDATA[" & Grupa.Kod & "]]></Kod>" & vbNewLine
+                Str1 = Str1 & "    <Nazwa><![CDATA[" & Grupa.Nazwa & "]]></Nazwa>" & vbNewLine
+                Str1 = Str1 & "  </Grupa>" & vbNewLine
+            Next
+
+            Str1 = Str1 & "</data>" & vbNewLine
+
+            ' -----------------------
+
+            If Str1.Trim <> "" Then
+                Dim Enc As New System.Text.UTF8Encoding(False)
+                Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_Grupy_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
+                Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
+                fileTO1.Write(Str1)
+                fileTO1.Flush()
+                fileTO1.Close()
+            End If
+
+            ' Wysyłka na FTP
+            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wysyłka na FTP...")
+            wfile_Log.Flush()
+
+            Dim FileNames() As String = System.IO.Directory.GetFiles(KatalogDysk, "Eksport_Grupy_*.xml")
+            If FileNames.Length > 0 Then
+                For Each fname In FileNames
+                    fname = Mid(fname, InStrRev(fname, "\") + 1)
+
+                    Dim pLogStr As String = "Eksport przebiegł pomyślnie."
+
+                    Try
+                        Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
+                        request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
+                        request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
+                        request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
+                        request.Proxy = Nothing
+                        request.UsePassive = pFTPActive
+
+                        Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
+                        Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
+                        PDrequestStream.Write(pFile, 0, pFile.Length)
+                        PDrequestStream.Flush()
+                        PDrequestStream.Close()
+                        PDrequestStream.Dispose()
+
+                        ' przeniesienie plików do katalogu wyslane
+                        Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
+
+                        pLogStr = pLogStr & " [" & fname & "]"
+
+                        NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
+
+                        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
+                        wfile_Log.Flush()
+
+                    Catch Ex As Exception
+                        pLogStr = "Eksport z błędami! [" & fname & "] " & vbNewLine & Ex.Message
+
+                        NotifyIcon1.ShowBalloonTip(150000, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
+
+                        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
+                        wfile_Log.Flush()
+                    End Try
+
+                    Application.DoEvents()
+                Next
+            Else
+                NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & "Brak danych do eksportu.", ToolTipIcon.Info)
+
+                wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & "Brak danych do eksportu.")
+                wfile_Log.Flush()
+            End If
+
+        Finally
+            wfile_Log.Flush()
+            wfile_Log.Close()
+
+            Timer1.Enabled = CheckBox_Automat.Checked
+            If CheckBox_Automat.Checked Then
+                Me.__czas = NumericUpDown1.Value
+                Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
+                Label_kolejne.Visible = True
+            End If
 
             TS_ProgressBar.Visible = False
-            TSL_Status.Visible = False
+            TSL_Status.Visible = True
+            TSL_Status.Text = "Oczekiwanie na eksport..."
 
-            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wersja DEMO eksportuje 10 towarów!")
-            wfile_Log.Flush()
-        End If
-
-        Application.DoEvents()
-
-        Dim KatalogDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
-        Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
-        Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
-        Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
-        Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
-        Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
-
-        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
-        wfile_Log.Flush()
-        Dim Str1 As String = ""
-
-        ' ---------------------------------------
-        ' GRUPY
-        pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
-
-        Dim pListaGrup As Dictionary(Of Integer, String) = pGrupy.Oddaj_Liste_ID_Towarow_W_Grupach_OPT(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw, True, True, JK_Bibliotekax_4.JK_Struktury.Grupy_Class._Separator_Kolumn_Enum.Tabulator)
-
-        ' A new instance is created so that only the settings below apply to the loaded tree.
-        pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
-        pGrupy.Separator_Grup = "\"
-        pGrupy.Co_Zawiera_Sciezka_Grup = JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw
-        pGrupy.Czy_Wysylac_Z_Grupy_Top = Czy_Wysylac_Z_Grupy_Top
-        pGrupy.Wczytaj_Grupy_Z_Tabeli("CDN.TwrGrupy", "TwG_GIDTyp = -16 and TwG_GrOTyp = -16", "TwG_TwGID", "TwG_GIDNumer", "TwG_GrONumer", "TwG_Kod", "TwG_Nazwa")
-
-        Dim pGrupy_Table() As JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Grupa = pGrupy.Oddaj_Grupy_By_Sciezka(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, True)
-
-        Str1 = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>" & vbNewLine & "<data>" & vbNewLine
-        For Each Grupa In pGrupy_Table
-            Str1 = Str1 & "  <Grupa>" & vbNewLine
-            Str1 = Str1 & "    <ID>" & Grupa.ID & "</ID>" & vbNewLine
-            Str1 = Str1 & "    <ParentID>" & Grupa.ParentID & "</ParentID>" & vbNewLine
-            Str1 = Str1 & "    <Sciezka><![CDATA[" & Grupa.Sciezka & "]]></Sciezka>" & vbNewLine
-            Str1 = Str1 & "    <Kod><![CDATA[" & Grupa.Kod & "]]></Kod>" & vbNewLine
-            Str1 = Str1 & "    <Nazwa><![CDATA[" & Grupa.Nazwa & "]]></Nazwa>" & vbNewLine
-            Str1 = Str1 & "  </Grupa>" & vbNewLine
-        Next
-
-        Str1 = Str1 & "</data>" & vbNewLine
-
-        ' -----------------------
-
-        If Str1.Trim <> "" Then
-            Dim Enc As New System.Text.UTF8Encoding(False)
-            Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_Grupy_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
-            Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
-            fileTO1.Write(Str1)
-            fileTO1.Flush()
-            fileTO1.Close()
-        End If
-
-        ' Wysyłka na FTP
-        wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Wysyłka na FTP...")
-        wfile_Log.Flush()
-
-        Dim FileNames() As String = System.IO.Directory.GetFiles(KatalogDysk, "Eksport_Grupy_*.xml")
-        If FileNames.Length > 0 Then
-            For Each fname In FileNames
-                fname = Mid(fname, InStrRev(fname, "\") + 1)
-
-                Dim pLogStr As String = "Eksport przebiegł pomyślnie."
-
-                Try
-                    Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
-                    request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
-                    request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
-                    request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
-                    request.Proxy = Nothing
-                    request.UsePassive = pFTPActive
-
-                    Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
-                    Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
-                    PDrequestStream.Write(pFile, 0, pFile.Length)
-                    PDrequestStream.Flush()
-                    PDrequestStream.Close()
-                    PDrequestStream.Dispose()
-
-                    ' przeniesienie plików do katalogu wyslane
-                    Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
-
-                    pLogStr = pLogStr & " [" & fname & "]"
-
-                    NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
-
-                    wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
-                    wfile_Log.Flush()
-
-                Catch Ex As Exception
-                    pLogStr = "Eksport z błędami! [" & fname & "] " & vbNewLine & Ex.Message
-
-                    NotifyIcon1.ShowBalloonTip(150000, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & pLogStr, ToolTipIcon.Info)
-
-                    wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & pLogStr)
-                    wfile_Log.Flush()
-                End Try
-
-                Application.DoEvents()
-            Next
-        Else
-            NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Zakończono eksport danych." & vbNewLine & vbNewLine & "Brak danych do eksportu.", ToolTipIcon.Info)
-
-            wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Zakończono eksport danych." & "Brak danych do eksportu.")
-            wfile_Log.Flush()
-        End If
-
-        wfile_Log.Flush()
-        wfile_Log.Close()
-
-        Timer1.Enabled = CheckBox_Automat.Checked
-        If CheckBox_Automat.Checked Then
-            Me.__czas = NumericUpDown1.Value
-            Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
-            Label_kolejne.Visible = True
-        End If
-
-        TS_ProgressBar.Visible = False
-        TSL_Status.Visible = True
-        TSL_Status.Text = "Oczekiwanie na eksport..."
-
+        End Try
     End Sub
 
     ''' <summary>
