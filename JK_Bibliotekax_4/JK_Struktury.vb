@@ -92,7 +92,7 @@ Public Class JK_Struktury
             Dim pCzlon As String = IIf(Co_Zawiera_Sciezka_Grup = Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw, _Grupa.Nazwa, _Grupa.Kod)
             _Grupa.Sciezka = IIf(_Sciezka_Rodzica = "", pCzlon, _Sciezka_Rodzica & Separator_Grup & pCzlon)
             Lista_Grup.Add(_Grupa)
-            For Each pDziecko As Grupa In _Grupy.Where(Function(g) g.ParentID = _Grupa.ID AndAlso Not Lista_Grup.Contains(g)).ToList
+            For Each pDziecko As Grupa In _Grupy.Where(Function(g) g.ParentID = _Grupa.ID)
                 Dodaj_Grupe(pDziecko, _Grupa.Sciezka, _Grupy)
             Next
         End Sub

@@ -7,7 +7,7 @@ Public Module Module_JK_Tabele
     Public _Wspolpraca_Z_Optima As Boolean = False
     Public _Sprawdzac_Wersje As Boolean = True
 
-    Public _Polaczenie As SqlConnection
+    Private _Polaczenie As SqlConnection
 
     ''' <summary>
     ''' Serwer, baza, użytkownik, hasło.

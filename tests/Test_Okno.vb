@@ -36,11 +36,7 @@ Public Class Test_Okno
         Using pForm = Otworz_Form1()
             pForm.__czas = 2
             pForm.Timer1.Interval = 50
-            Dim pKoniec As Date = Now.AddSeconds(30)
-            Do Until File.Exists(Path.Combine(Katalog_FTP, "Eksport_.xml")) OrElse Now > pKoniec
-                Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            Loop
+            Czekaj(Function() File.Exists(Path.Combine(Katalog_FTP, "Eksport_.xml")), 30)
             pForm.Timer1.Enabled = False
             Assert.True(File.Exists(Path.Combine(Katalog_FTP, "Eksport_.xml")))
             Assert.InRange(pForm.__czas, 50L, 59L)
