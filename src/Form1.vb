@@ -256,31 +256,30 @@ Public Class Form1
             Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
             Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
             Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
-            ' pFTPActive holds the value for UsePassive: "Tak" gives False (active mode), and anything
-            ' else gives True (passive).
-            Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
+            ' "Tak" gives active mode; anything else gives passive.
+            Dim pFTPPassive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
             Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
 
             wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
             wfile_Log.Flush()
             ' The price numbers are read as text and converted to the Integer parameters. A value that
             ' is not numeric throws before any query runs.
-            Dim Str1 As String = Przygotuj_Plik(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod rrupy do wysyłki", False).ToString.Trim,
+            Dim pXML As String = Przygotuj_Plik(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod rrupy do wysyłki", False).ToString.Trim,
                                                 JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod magazynu do wysyłki", False).ToString.Trim,
                                                 JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny brutto", False).ToString.Trim,
                                                 JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Numer ceny netto", False).ToString.Trim)
 
             ' An empty result writes no file, but the upload below still sends any XML already in the
             ' folder.
-            If Str1.Trim <> "" Then
+            If pXML.Trim <> "" Then
                 Dim Enc As New System.Text.UTF8Encoding(False)
                 ' UTF8Encoding(False) writes no byte order mark. The header inside the text already
                 ' declares utf-8.
-                Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
-                Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
-                fileTO1.Write(Str1)
-                fileTO1.Flush()
-                fileTO1.Close()
+                Dim pPlikXML As New System.IO.StreamWriter(KatalogDysk & "Eksport_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
+                pXML = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(pXML)
+                pPlikXML.Write(pXML)
+                pPlikXML.Flush()
+                pPlikXML.Close()
             End If
 
             ' Wysyłka na FTP
@@ -308,14 +307,14 @@ Public Class Form1
                         ' Nothing turns off any default proxy, so the request connects to the server
                         ' directly.
                         request.Proxy = Nothing
-                        request.UsePassive = pFTPActive
+                        request.UsePassive = pFTPPassive
 
                         Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
-                        Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
-                        PDrequestStream.Write(pFile, 0, pFile.Length)
-                        PDrequestStream.Flush()
-                        PDrequestStream.Close()
-                        PDrequestStream.Dispose()
+                        Dim pRequestStream As System.IO.Stream = request.GetRequestStream()
+                        pRequestStream.Write(pFile, 0, pFile.Length)
+                        pRequestStream.Flush()
+                        pRequestStream.Close()
+                        pRequestStream.Dispose()
 
                         ' przeniesienie plików do katalogu wyslane
                         Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
@@ -707,12 +706,12 @@ Public Class Form1
             Dim pAdresFTP As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.Trim, "/")
             Dim pUserNameFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString.Trim
             Dim pHasloFTP As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString.Trim
-            Dim pFTPActive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
+            Dim pFTPPassive As Boolean = IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP active <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", False, True)
             Dim pKatalogWyslanePlikiDysk As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Katalog wysłanych na dysku", False).ToString.Trim, "\")
 
             wfile_Log.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; " & "Generowanie pliku XML...")
             wfile_Log.Flush()
-            Dim Str1 As String = ""
+            Dim pXML As String = ""
 
             ' ---------------------------------------
             ' GRUPY
@@ -729,28 +728,28 @@ Public Class Form1
 
             Dim pGrupy_Table() As JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Grupa = pGrupy.Oddaj_Grupy_By_Sciezka(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, True)
 
-            Str1 = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>" & vbNewLine & "<data>" & vbNewLine
+            pXML = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>" & vbNewLine & "<data>" & vbNewLine
             For Each Grupa In pGrupy_Table
-                Str1 = Str1 & "  <Grupa>" & vbNewLine
-                Str1 = Str1 & "    <ID>" & Grupa.ID & "</ID>" & vbNewLine
-                Str1 = Str1 & "    <ParentID>" & Grupa.ParentID & "</ParentID>" & vbNewLine
-                Str1 = Str1 & "    <Sciezka><![CDATA[" & Grupa.Sciezka & "]]></Sciezka>" & vbNewLine
-                Str1 = Str1 & "    <Kod><![CDATA[" & Grupa.Kod & "]]></Kod>" & vbNewLine
-                Str1 = Str1 & "    <Nazwa><![CDATA[" & Grupa.Nazwa & "]]></Nazwa>" & vbNewLine
-                Str1 = Str1 & "  </Grupa>" & vbNewLine
+                pXML = pXML & "  <Grupa>" & vbNewLine
+                pXML = pXML & "    <ID>" & Grupa.ID & "</ID>" & vbNewLine
+                pXML = pXML & "    <ParentID>" & Grupa.ParentID & "</ParentID>" & vbNewLine
+                pXML = pXML & "    <Sciezka><![CDATA[" & Grupa.Sciezka & "]]></Sciezka>" & vbNewLine
+                pXML = pXML & "    <Kod><![CDATA[" & Grupa.Kod & "]]></Kod>" & vbNewLine
+                pXML = pXML & "    <Nazwa><![CDATA[" & Grupa.Nazwa & "]]></Nazwa>" & vbNewLine
+                pXML = pXML & "  </Grupa>" & vbNewLine
             Next
 
-            Str1 = Str1 & "</data>" & vbNewLine
+            pXML = pXML & "</data>" & vbNewLine
 
             ' -----------------------
 
-            If Str1.Trim <> "" Then
+            If pXML.Trim <> "" Then
                 Dim Enc As New System.Text.UTF8Encoding(False)
-                Dim fileTO1 As New System.IO.StreamWriter(KatalogDysk & "Eksport_Grupy_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
-                Str1 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(Str1)
-                fileTO1.Write(Str1)
-                fileTO1.Flush()
-                fileTO1.Close()
+                Dim pPlikXML As New System.IO.StreamWriter(KatalogDysk & "Eksport_Grupy_" & IIf(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Nazwa pliku wynikowego <1- stała / 2 - stała + datetime>", False).ToString.Trim = "1", "", Format(Now, "yyyy-MM-dd_HH.mm.ss")) & ".xml", False, Enc)
+                pXML = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Konwertuj_Tekst_WIN_UTF8(pXML)
+                pPlikXML.Write(pXML)
+                pPlikXML.Flush()
+                pPlikXML.Close()
             End If
 
             ' Wysyłka na FTP
@@ -770,14 +769,14 @@ Public Class Form1
                         request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
                         request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
                         request.Proxy = Nothing
-                        request.UsePassive = pFTPActive
+                        request.UsePassive = pFTPPassive
 
                         Dim pFile = System.IO.File.ReadAllBytes(KatalogDysk & fname)
-                        Dim PDrequestStream As System.IO.Stream = request.GetRequestStream()
-                        PDrequestStream.Write(pFile, 0, pFile.Length)
-                        PDrequestStream.Flush()
-                        PDrequestStream.Close()
-                        PDrequestStream.Dispose()
+                        Dim pRequestStream As System.IO.Stream = request.GetRequestStream()
+                        pRequestStream.Write(pFile, 0, pFile.Length)
+                        pRequestStream.Flush()
+                        pRequestStream.Close()
+                        pRequestStream.Dispose()
 
                         ' przeniesienie plików do katalogu wyslane
                         Microsoft.VisualBasic.FileIO.FileSystem.MoveFile(KatalogDysk & fname, pKatalogWyslanePlikiDysk & fname, True)
