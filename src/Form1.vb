@@ -188,7 +188,7 @@ Public Class Form1
     ''' The saved settings are loaded into the controls and fields. _load is cleared last, so the
     ''' change events raised here do not write values back to the registry.
     ''' </summary>
-    Private Sub Form_Export_OPT1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         SS_Dolny.Visible = True
         SS_Gorny.Visible = True
 
