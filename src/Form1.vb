@@ -298,7 +298,7 @@ Public Class Form1
 
                     Try
                         ' The FTP URL is the configured address followed directly by the file name.
-                        Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
+                        Dim request As System.Net.FtpWebRequest = DirectCast(System.Net.FtpWebRequest.Create(pAdresFTP & fname), System.Net.FtpWebRequest)
                         request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
                         request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
                         ' The timeout is given in milliseconds and converted from the stored text. A
@@ -717,7 +717,7 @@ Public Class Form1
             ' GRUPY
             pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
 
-            Dim pListaGrup As Dictionary(Of Integer, String) = pGrupy.Oddaj_Liste_ID_Towarow_W_Grupach_OPT(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw, True, True, JK_Bibliotekax_4.JK_Struktury.Grupy_Class._Separator_Kolumn_Enum.Tabulator)
+            pGrupy.Oddaj_Liste_ID_Towarow_W_Grupach_OPT(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Ścieżka startowa grupy do wysyłki (np. GRUPA GŁÓWNA\Rośliny\Kwiaty)", False).ToString.Trim, JK_Bibliotekax_4.JK_Struktury.Grupy_Class.Co_Zawiera_Sciezka_Grup_Enum.Z_Nazw, True, True, JK_Bibliotekax_4.JK_Struktury.Grupy_Class._Separator_Kolumn_Enum.Tabulator)
 
             ' A new instance is created so that only the settings below apply to the loaded tree.
             pGrupy = New JK_Bibliotekax_4.JK_Struktury.Grupy_Class
@@ -764,7 +764,7 @@ Public Class Form1
                     Dim pLogStr As String = "Eksport przebiegł pomyślnie."
 
                     Try
-                        Dim request As System.Net.FtpWebRequest = DirectCast((System.Net.FtpWebRequest.Create(pAdresFTP & fname)), System.Net.FtpWebRequest)
+                        Dim request As System.Net.FtpWebRequest = DirectCast(System.Net.FtpWebRequest.Create(pAdresFTP & fname), System.Net.FtpWebRequest)
                         request.Credentials = New System.Net.NetworkCredential(pUserNameFTP, pHasloFTP)
                         request.Method = System.Net.WebRequestMethods.Ftp.UploadFile
                         request.Timeout = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("FTP Timeout (ms)", False).ToString.Trim
