@@ -15,10 +15,11 @@ Public Module Module_JK_Tabele
     Public ReadOnly Nazwy_Polaczenia() As String = {"Serwer SQL", "Baza SQL", "Użytkownik SQL", "Hasło SQL"}
 
     ''' <summary>
-    ''' Otwiera połączenie z danymi z rejestru. Gdy ich nie ma albo połączenie się nie udaje, a
-    ''' _Czy_Pytac = True, okno połączenia pyta o nie, aż połączenie się otworzy (dane zostają
-    ''' zapisane) albo użytkownik anuluje. _Form.Tag: True po połączeniu, False po anulowaniu.
-    ''' _Moduly to moduły Optimy (np. "KB;KP"), do logowania w samej Optimie, której tu nie ma.
+    ''' Otwiera połączenie z danymi z rejestru. Gdy ich nie ma albo połączenie się nie udaje, okno
+    ''' połączenia pyta o nie, aż połączenie się otworzy (dane zostają zapisane) albo użytkownik
+    ''' anuluje. _Form.Tag: True po połączeniu, False po anulowaniu. _Moduly to moduły Optimy
+    ''' (np. "KB;KP"), do logowania w samej Optimie, której tu nie ma; program wywołuje tę metodę
+    ''' tylko z _Czy_Komunikaty = False i _Czy_Pytac = True.
     ''' </summary>
     Public Sub Ustal_Connection(ByVal _Form As Form, ByVal _Czy_Komunikaty As Boolean, ByVal _Moduly As String, ByVal _Czy_Pytac As Boolean)
         Dim pDane(3) As String
@@ -29,12 +30,6 @@ Public Module Module_JK_Tabele
         Dim pBlad As String = Otworz_Polaczenie(pDane)
         Do While pBlad <> ""
             LOG_Zapisz_do_LOGu("Błąd połączenia z bazą: " & pBlad, "SQL", "Ścieżka do plików LOG")
-            If Not _Czy_Pytac Then
-                If _Czy_Komunikaty Then MsgBox(pBlad, MsgBoxStyle.Critical)
-                _Form.Tag = False
-                Exit Sub
-            End If
-
             Using pOkno As New Form_Polaczenie
                 pOkno.Ustaw_Dane(pDane, pBlad)
                 If pOkno.ShowDialog() <> DialogResult.OK Then

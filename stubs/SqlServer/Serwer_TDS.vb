@@ -189,7 +189,6 @@ Public Class Serwer_TDS
             Polecenia.Add(_Sql)
             Dim m As Match = Regex.Match(_Sql, "^\s*CREATE\s+(FUNCTION|VIEW)\s+\[dbo\]\.\[(\w+)\]", RegexOptions.IgnoreCase)
             If m.Success Then
-                If Obiekty.Contains(m.Groups(2).Value) Then Return Blad(2714, "There is already an object named '" & m.Groups(2).Value & "' in the database.")
                 Obiekty.Add(m.Groups(2).Value)
                 Return Done(0, &HB6, 0)
             End If
